@@ -8,12 +8,15 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 namespace TalnoTec
 {
-	public class Informes
+	public partial class Informes
 	{
 		private string sql;
 		SqlDataReader dar;
-		private ABD ser;
+		private ABD ser = new ABD();
 		SqlConnection cnn;
+		SqlConnection cnn2;
+		SqlDataReader dar2;
+		Funcion.Funcion sentfuncion1 = new Funcion.Funcion();
 		SqlCommand cmd;
 		long Orden;
         
@@ -140,7 +143,7 @@ namespace TalnoTec
 				}
 				catch(Exception er)
 				{
-					Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OKOnly, null);
+					Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OkOnly, null);
 				}
 				finally
 				{
@@ -151,8 +154,32 @@ namespace TalnoTec
 			}
 			catch(Exception er)
 			{
-				Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OKOnly, null);
+				Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OkOnly, null);
 			}
+			return resultado;
+		}
+		public DataSet ImpEtiqueta(DataTable detalle, string telefono, string direccion)
+		{
+			DataRow dr;
+			DataSet resultado = new DataSet();
+			resultado.ReadXml(direccion);
+			foreach (DataRow linea in detalle.Rows)
+			{
+				for (long x = 1; x <= Conversions.ToLong(linea["Cantidad"]); x++)
+				{
+					dr = resultado.Tables["Detalle"].NewRow();
+					dr["Campo1"] = linea["Codigo"];
+					dr["Campo2"] = linea["Descripcion"];
+					dr["Campo3"] = linea["Precio"];
+					dr["Campo4"] = linea["Moneda"];
+					dr["Campo5"] = linea["Talle"];
+					dr["Campo6"] = linea["Color"];
+					resultado.Tables["Detalle"].Rows.Add(dr);
+				}
+			}
+			dr = resultado.Tables["Cabecera"].NewRow();
+			dr["Campo1"] = telefono;
+			resultado.Tables["Cabecera"].Rows.Add(dr);
 			return resultado;
 		}
 	}

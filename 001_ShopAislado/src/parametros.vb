@@ -1,0 +1,3 @@
+Public Class parametros
+    Public CodBuscar As Long
+End Class

@@ -30,6 +30,31 @@ Public Class ImpresionNuevaTests
     End Sub
 
     <Fact>
+    Public Sub UnaClaveEquivocadaAvisaYSigueEnAcceso()
+        Dim Titulo As String = ""
+        Dim SigueAbierto As Boolean
+        Principal.Entrar = 0
+        EnUI(Sub()
+                 Dim Acceso As New Acceso
+                 Acceso.Show()
+                 Responder(Sub(m)
+                               Titulo = m.Text
+                               m.DialogResult = DialogResult.OK
+                           End Sub)
+                 Acceso.TextBox1.Text = "ADMIN"
+                 Acceso.TextBox2.Text = "otra"
+                 Acceso.cmdAceptar.PerformClick()
+                 SigueAbierto = Acceso.Visible AndAlso Principal.Entrar = 0 AndAlso Acceso.TextBox2.Text = ""
+                 Acceso.TextBox2.Text = "admin"
+                 Acceso.cmdAceptar.PerformClick()
+             End Sub)
+        Assert.Equal("Acceso", Titulo)
+        Assert.True(SigueAbierto)
+        Assert.Equal(1, Principal.Entrar)
+        Assert.Equal(1, Principal.UsuNivelAcceso)
+    End Sub
+
+    <Fact>
     Public Sub ElMenuAbreLaPantallaDeEtiquetasConSusColores()
         EnUI(Sub()
                  Dim Stock As New MDIStock With {.IsMdiContainer = True}

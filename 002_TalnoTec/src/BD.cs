@@ -9,9 +9,11 @@ namespace BD
 	// Abre y cierra las conexiones a la base; el servidor sale de IpMaquina en ElriVo.xml
 	public class ABD
 	{
+		private static string cadena;
+
 		public SqlConnection Abrir()
 		{
-			SqlConnection cnn = new SqlConnection(Cadena());
+			SqlConnection cnn = new SqlConnection(cadena ?? (cadena = Cadena()));
 			cnn.Open();
 			return cnn;
 		}

@@ -489,9 +489,9 @@ Public Class ImpresionNueva
          DesColor = objFuncion.Descripcion_Tabla("DESCOLOR", "COLOR", "NUMCOLOR", numcolor, Principal.EmpCodigo)
 
          Dim tipocliente As String = objFuncion.Validar_Tabla("CODTIPOCLIENTE", "TIPOCLIENTE", "NUMTIPOCLIENTE = '2' OR NUMTIPOCLIENTE ", "DET", Principal.EmpCodigo)
-         PrecioProducto = objFuncion.Descripcion_Tabla("'') AS NADA,ISNULL(P.PRECIOVENTA,0", "PRECIO P", "P.CODPRODUCTO = " & TextBox9.Tag & "  AND CODEMPRESA = " & Principal.EmpCodigo & " --------", "MARCOS(", Principal.EmpCodigo, 1)
+         PrecioProducto = objFuncion.Descripcion_Tabla("'') AS NADA,ISNULL(P.PRECIOVENTA,0", "PRECIO P", "P.CODPRODUCTO = " & TextBox9.Tag & "  AND CODEMPRESA = " & Principal.EmpCodigo & " --------", "MARCOS(", 1)
          Dim Codiva As Long = objFuncion.Validar_Tabla("CODIVA", "PRODUCTOS", "CODPRODUCTO", TextBox9.Tag, Principal.EmpCodigo)
-         Dim Coef As Decimal = objFuncion.Descripcion_Tabla("'') AS NADA,ISNULL(I.COHEFICIENTE,0", "IVA I", "I.CODIVA = " & Codiva & "  AND CODEMPRESA = " & Principal.EmpCodigo & " --------", "MARCOS(", Principal.EmpCodigo, 1)
+         Dim Coef As Decimal = objFuncion.Descripcion_Tabla("'') AS NADA,ISNULL(I.COHEFICIENTE,0", "IVA I", "I.CODIVA = " & Codiva & "  AND CODEMPRESA = " & Principal.EmpCodigo & " --------", "MARCOS(", 1)
          Dim CodMoneda As Long = objFuncion.Validar_Tabla("CODMONEDA", "PRECIO", "CODPRIORIDAD = 1 AND CODPRODUCTO", TextBox9.Tag, Principal.EmpCodigo)
          NumMone = objFuncion.Descripcion_Tabla("NUMMONEDA", "MONEDA", "CODMONEDA", CodMoneda, Principal.EmpCodigo)
          NumSimbolo = objFuncion.Descripcion_Tabla("SIMBOLO", "MONEDA", "CODMONEDA", CodMoneda, Principal.EmpCodigo)

@@ -12,18 +12,18 @@ namespace Funcion
 		// Primer valor de <campo> en <tabla> donde <campoWhere> = valor, para la empresa; 0 si no hay
 		public long Validar_Tabla(string campo, string tabla, string campoWhere, string valor, long empCodigo)
 		{
-			object valorLeido = Leer("SELECT " + campo + " FROM " + tabla + " WHERE " + campoWhere + " = @valor AND CODEMPRESA = @emp", valor, empCodigo, 0);
+			object valorLeido = Leer("SELECT " + campo + " FROM " + tabla + " WHERE " + campoWhere + " = @valor AND CODEMPRESA = @emp", valor, empCodigo, null);
 			return valorLeido == null || valorLeido == DBNull.Value ? 0 : Convert.ToInt64(valorLeido);
 		}
 
-		// Columna <orden> de la primera fila, sin espacios; null si no hay
-		public string Descripcion_Tabla(string campo, string tabla, string campoWhere, string valor, long empCodigo, int orden = 0)
+		// RTRIM(<campo>) de la primera fila, leído por su nombre DESCRIPCION, sin espacios; null si no hay
+		public string Descripcion_Tabla(string campo, string tabla, string campoWhere, string valor, long empCodigo)
 		{
-			object valorLeido = Leer("SELECT RTRIM(" + campo + ") FROM " + tabla + " WHERE " + campoWhere + " = @valor AND CODEMPRESA = @emp", valor, empCodigo, orden);
+			object valorLeido = Leer("SELECT RTRIM(" + campo + ") AS DESCRIPCION FROM " + tabla + " WHERE " + campoWhere + " = @valor AND CODEMPRESA = @emp", valor, empCodigo, "DESCRIPCION");
 			return valorLeido == null || valorLeido == DBNull.Value ? null : valorLeido.ToString().Trim();
 		}
 
-		private object Leer(string sql, string valor, long empCodigo, int orden)
+		private object Leer(string sql, string valor, long empCodigo, string columna)
 		{
 			SqlConnection cnn = ser.Abrir();
 			try
@@ -33,7 +33,7 @@ namespace Funcion
 				cmd.Parameters.AddWithValue("@emp", empCodigo);
 				using (SqlDataReader dar = cmd.ExecuteReader())
 				{
-					return dar.Read() ? dar.GetValue(orden) : null;
+					return dar.Read() ? (columna == null ? dar.GetValue(0) : dar[columna]) : null;
 				}
 			}
 			finally

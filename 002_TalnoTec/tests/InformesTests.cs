@@ -210,7 +210,7 @@ namespace TalnoTec.Tests
 			Assert.Equal("GORRA", f.Descripcion_Tabla("DESPRODUCTO", "PRODUCTOS", "CODPRODUCTO", "4", 7));
 			Assert.Null(f.Descripcion_Tabla("DESPRODUCTO", "PRODUCTOS", "CODPRODUCTO", "5", 7));
 			Assert.Null(f.Descripcion_Tabla("DESPRODUCTO", "PRODUCTOS", "CODPRODUCTO", null, 7));
-			Assert.Equal(1500m, decimal.Parse(f.Descripcion_Tabla("'') AS NADA,ISNULL(P.PRECIOVENTA,0", "PRECIO P", "P.CODPRODUCTO = 4  AND CODEMPRESA = 7 --------", "MARCOS(", 7, 1)));
+			Assert.Equal(1500m, decimal.Parse(f.Descripcion_Tabla("'') AS NADA,ISNULL(P.PRECIOVENTA,0", "PRECIO P", "P.CODPRODUCTO = 4  AND CODEMPRESA = 7 --------", "MARCOS(", 1)));
 		}
 	}
 }

@@ -498,7 +498,7 @@ Public Class ImpresionNueva
 
 
          If NumMone = "DL" Then
-            PrecioProducto = Math.Round(PrecioProducto * Coef)
+            PrecioProducto = Math.Round(PrecioProducto * Coef, 2)
          Else
             PrecioProducto = Math.Round(PrecioProducto * Coef)
          End If
@@ -964,35 +964,36 @@ Public Class ImpresionNueva
          Dim i As Object = 0
          Dim h As Long
          Dim x As Long
+         Dim Texto As String
          For h = 0 To detDetalle.Rows.Count - 1
             For x = 1 To detDetalle.Rows(h)("CANTIDAD")
                writer.WriteLine(" ")
                writer.WriteLine("N")
                writer.Write("B250,10,0,1B,1,4,30,B,")
                writer.Write(Chr(34))
-               TextBox9.Text = RTrim(detDetalle.Rows(h)("CODIGO"))
-               writer.Write(TextBox9.Text)
+               Texto = RTrim(detDetalle.Rows(h)("CODIGO"))
+               writer.Write(Texto)
                writer.Write(Chr(34))
                writer.Write(Chr(13))
                writer.Write(Chr(10))
                writer.Write("A250,70,0,2,1,1,N,")
                writer.Write(Chr(34))
-               TextBox10.Text = RTrim(detDetalle.Rows(h)("DESCRIPCION"))
-               If TextBox10.Text.Trim.Length > 40 Then
-                  TextBox10.Text = TextBox10.Text.Substring(0, 40)
+               Texto = RTrim(detDetalle.Rows(h)("DESCRIPCION"))
+               If Texto.Trim.Length > 40 Then
+                  Texto = Texto.Substring(0, 40)
                End If
-               writer.Write(TextBox10.Text.Trim)
+               writer.Write(Texto.Trim)
                writer.Write(Chr(34))
                writer.Write(Chr(13))
                writer.Write(Chr(10))
                writer.Write("A250,90,0,2,1,1,N,")
                writer.Write(Chr(34))
 
-               TextBox10.Text = "Tienda Ejemplo"
-               If TextBox10.Text.Trim.Length > 40 Then
-                  TextBox10.Text = TextBox10.Text.Substring(0, 40)
+               Texto = "Tienda Ejemplo"
+               If Texto.Trim.Length > 40 Then
+                  Texto = Texto.Substring(0, 40)
                End If
-               writer.Write(TextBox10.Text.Trim)
+               writer.Write(Texto.Trim)
                writer.Write(Chr(34))
                writer.Write(Chr(13))
                writer.Write(Chr(10))
@@ -1005,15 +1006,15 @@ Public Class ImpresionNueva
             i += 1
 
          Next
-         ' '////////////////////////////////////////////////////////////////////////
-         writer.Flush()
-         'Cerramos los streams
-         writer.Close()
-         'Cerramos los streams
-         stream.Close()
-         retval = CloseHandle(hPort)
-         retval = CloseHandle(hPort)
       End If
+      ' '////////////////////////////////////////////////////////////////////////
+      writer.Flush()
+      'Cerramos los streams
+      writer.Close()
+      'Cerramos los streams
+      stream.Close()
+      retval = CloseHandle(hPort)
+      retval = CloseHandle(hPort)
    End Sub
 
    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click

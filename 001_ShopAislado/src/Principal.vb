@@ -174,11 +174,13 @@ Module Principal
                     DESCUEDIFCAMPAGO = dr("DESDIFCAMPAGO")
                     DESCUEDIFCAMCOBRO = dr("DESDIFCAMCOBRO")
                 Loop
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             Finally
                 dr.Close()
             End Try
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 

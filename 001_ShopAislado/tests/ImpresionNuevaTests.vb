@@ -30,6 +30,26 @@ Public Class ImpresionNuevaTests
     End Sub
 
     <Fact>
+    Public Sub UnaConfiguracionConUnNuloAvisaElError()
+        Dim Avisos As Integer
+        Sql("DELETE FROM CONFIGURACION WHERE CODEMPRESA = 9", "INSERT INTO CONFIGURACION (CODEMPRESA, MONEDA1) VALUES (9, 'DL')")
+        Principal.EmpCodigo = 9
+        Try
+            EnUI(Sub()
+                     Responder(Sub(m)
+                                   Avisos += 1
+                                   m.DialogResult = DialogResult.OK
+                               End Sub)
+                     Principal.CargarConfiguraciones()
+                 End Sub)
+        Finally
+            Principal.EmpCodigo = 1
+        End Try
+        Assert.Equal("DL", Principal.MONEDA1)
+        Assert.Equal(1, Avisos)
+    End Sub
+
+    <Fact>
     Public Sub UnaClaveEquivocadaAvisaYSigueEnAcceso()
         Dim Titulo As String = ""
         Dim SigueAbierto As Boolean

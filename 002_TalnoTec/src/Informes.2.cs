@@ -93,6 +93,7 @@ namespace TalnoTec
             {
                 ProjectData.SetProjectError(ex);
                 Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
+                this.ser.Cerrar(ref this.cnn);
                 ProjectData.ClearProjectError();
             }
             return set;
@@ -198,6 +199,7 @@ namespace TalnoTec
             {
                 ProjectData.SetProjectError(ex);
                 Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
+                this.ser.Cerrar(ref this.cnn);
                 ProjectData.ClearProjectError();
             }
             return set;
@@ -237,6 +239,7 @@ namespace TalnoTec
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
+                Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
                 ProjectData.ClearProjectError();
             }
             finally

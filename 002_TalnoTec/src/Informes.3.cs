@@ -59,16 +59,18 @@ namespace TalnoTec
                     dr["Numero1"] = cantidadRegistro;
                     ds.Tables["Cabecera"].Rows.Add(dr);
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    Interaction.MsgBox(ex.ToString());
                 }
                 finally
                 {
                     dar.Close();
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                Interaction.MsgBox(ex.ToString());
             }
             finally
             {
@@ -218,7 +220,7 @@ namespace TalnoTec
                             dr["Numero2"] = dar2["IMPORTE"];
                             if (Convert.ToDouble(dar["CODMONEDAINGRESO"]) == Convert.ToDouble(dar2["CODMONEDA"]))
                             {
-                                dr["Numero3"] = Math.Round(Convert.ToDouble(dar2["IMPORTE"]));
+                                dr["Numero3"] = dar2["IMPORTE"];
                             }
                             else
                             {
@@ -275,7 +277,7 @@ namespace TalnoTec
             }
             finally
             {
-                dar.Close();
+                dar?.Close();
                 ser.Cerrar(ref cnn);
                 ser.Cerrar(ref cnn2);
             }
@@ -358,7 +360,7 @@ namespace TalnoTec
             }
             finally
             {
-                dar.Close();
+                dar?.Close();
                 ser.Cerrar(ref cnn);
                 ser.Cerrar(ref cnn2);
             }

@@ -55,7 +55,7 @@ namespace TalnoTec
 				}
 				catch(Exception er)
 				{
-					er.ToString();
+					Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OkOnly, null);
 				}
 				finally
 				{
@@ -64,7 +64,7 @@ namespace TalnoTec
 					ser.Cerrar(ref cnn);
 				}
 			}
-			finally{}
+			finally{ ser.Cerrar(ref cnn); }
 			return resultado;
 		}
 		public DataSet InfVentasporVendedor(string Direccion, long EmpCodigo, string EmpDescripcion, long codMoneda, string MonedaInforme, string DesMonedaInforme, string CotizacionMonedaInf, string DesdeSucursal, string HastaSucursal, string DesdeNumero, string HastaNumero, string DesdeVendedor, string HastaVendedor, string DesdeMoneda, string HastaMoneda, string DesdeComprobante, string HastaComprobante, string DesdeFecha, string HastaFecha, string DesSuc1, string DesSuc2, string DesVendedor1, string DesVendedor2, string DesComprobante1, string DesComprobante2, string DesMoneda1, string DesMoneda2, int DTipoDeVta, int HTipoDeVta, string condiciones, string Orden, string Ascendente, string OrdenDelInfor, int canDecimales)
@@ -155,6 +155,7 @@ namespace TalnoTec
 			catch(Exception er)
 			{
 				Interaction.MsgBox("Error\r\n" + er.Message, MsgBoxStyle.OkOnly, null);
+				ser.Cerrar(ref cnn);
 			}
 			return resultado;
 		}

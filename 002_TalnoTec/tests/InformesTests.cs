@@ -1,7 +1,11 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Linq;
+using System.Runtime.ExceptionServices;
+using System.Threading;
+using System.Windows.Forms;
 using BD;
 using TalnoTec;
 using Xunit;
@@ -53,6 +57,38 @@ namespace TalnoTec.Tests
 
 		static DataRow[] Filas(DataSet ds, string tabla) => ds.Tables[tabla].Rows.Cast<DataRow>().ToArray();
 
+		// Runs a report on a window thread of its own, answers OK to each message box that it shows and gives back how many it showed
+		static int Avisos(Action informe)
+		{
+			int avisos = 0;
+			Exception falla = null;
+			var hilo = new Thread(() =>
+			{
+				var vistos = new HashSet<Form>();
+				var reloj = new System.Windows.Forms.Timer { Interval = 100 };
+				reloj.Tick += (s, e) =>
+				{
+					foreach (var f in Application.OpenForms.Cast<Form>().ToArray())
+						if (f.Modal && vistos.Add(f))
+						{
+							avisos++;
+							f.DialogResult = DialogResult.OK;
+						}
+				};
+				reloj.Start();
+				try { informe(); } catch (Exception ex) { falla = ex; }
+				reloj.Dispose();
+			});
+			hilo.SetApartmentState(ApartmentState.STA);
+			hilo.Start();
+			hilo.Join();
+			if (falla != null) ExceptionDispatchInfo.Capture(falla).Throw();
+			return avisos;
+		}
+
+		static ConnectionState Estado(Informes informe, string conexion) =>
+			((System.Data.SqlClient.SqlConnection)typeof(Informes).GetField(conexion, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(informe)).State;
+
 		[Fact]
 		public void UbicacionProductoListaDondeEstaCadaProducto()
 		{
@@ -62,6 +98,15 @@ namespace TalnoTec.Tests
 			var d = Filas(ds, "Detalle").Single();
 			Assert.Equal(new object[] { "779001", "REMERA", "01", "CENTRO", "ESTANTE 3", "15/03/2026" }, new[] { d["Campo1"], d["Campo2"], d["Campo3"], d["Campo4"], d["Campo5"], d["Campo6"] });
 			Assert.Equal(1m, Filas(ds, "Cabecera").Single()["Numero1"]);
+		}
+
+		[Fact]
+		public void UnEsquemaSinCabeceraAvisaElError()
+		{
+			var sinCabecera = Path.Combine(Path.GetTempPath(), "SinCabecera.xsd");
+			File.WriteAllText(sinCabecera, File.ReadAllText(Xsd).Replace("\"Cabecera\"", "\"Otra\""));
+			Assert.Equal(1, Avisos(() => informes.InfUbicacionProducto(sinCabecera, 7, "EMPRESA", 1, "CENTRO")));
+			Assert.Equal(1, Avisos(() => informes.InfSucursal(sinCabecera, 7, "EMPRESA", 1, "CENTRO")));
 		}
 
 		[Fact]
@@ -172,6 +217,26 @@ namespace TalnoTec.Tests
 			Assert.Equal("EF", d[1]["Campo5"]);
 			Assert.All(d, f => Assert.Equal(1100m, Convert.ToDecimal(f["Numero4"])));
 			Assert.Equal(1m, Filas(ds, "Cabecera").Single()["Numero1"]);
+		}
+
+		[Fact]
+		public void ControlCargaMovimientosCajaDejaLosCentavosDeUnCobroEnLaMonedaDelIngreso()
+		{
+			Sql("INSERT INTO TIPOFORMACOBRO VALUES (1, 'EF', 'EFECTIVO')",
+				"INSERT INTO CAJA VALUES ('1', 'CAJA 1')",
+				"INSERT INTO CAJAINGRESOS VALUES (2, 7, '1', '2026-03-15', 2, 0, 7000, 0)",
+				"INSERT INTO CAJAFORMACOBRO VALUES (1, 2, 1, 2, 7000, 10.75)");
+			var d = Filas(informes.infControlCargaMovimientosCaja(Xsd, 7, "EMPRESA", "", "", "", "", 2, "DL", "7000", 2, 2, ""), "Detalle").Single();
+			Assert.Equal(10.75m, Convert.ToDecimal(d["Numero3"]));
+		}
+
+		[Fact]
+		public void UnaConsultaDeCajaOFacturasQueFallaAvisaYCierraLasConexiones()
+		{
+			var facturas = new Informes();
+			Assert.Equal(1, Avisos(() => informes.infControlCargaMovimientosCaja(Xsd, 7, "EMPRESA", "", "", "", "", 1, "GS", "1", 0, 0, "AND CI.FECINGRESO >= '31/02/2026'")));
+			Assert.Equal(1, Avisos(() => facturas.infControlFacturas(Xsd, 7, "EMPRESA", "", "", "", "", 1, "GS", "1", 0, "AND V.FECHAVENTA >= '31/02/2026'")));
+			Assert.Equal(new[] { ConnectionState.Closed, ConnectionState.Closed, ConnectionState.Closed }, new[] { Estado(informes, "cnn"), Estado(informes, "cnn2"), Estado(facturas, "cnn") });
 		}
 
 		[Fact]

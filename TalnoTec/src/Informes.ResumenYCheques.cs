@@ -2,11 +2,9 @@ namespace TalnoTec
 {
     using BD;
     using Microsoft.VisualBasic;
-    using Microsoft.VisualBasic.CompilerServices;
     using System;
     using System.Data;
     using System.Data.SqlClient;
-    using System.Runtime.CompilerServices;
 
     public partial class Informes
     {
@@ -17,12 +15,12 @@ namespace TalnoTec
             set.Dispose();
             set.ReadXml(Direccion);
             this.cnn = this.ser.Abrir();
-            this.sql = "DECLARE @DESDE DATETIME, @HASTA DATETIME, @DESNUMERO NUMERIC(18), @HASNUMERO NUMERIC(18),@DesSucursal VARCHAR(5), @HasSucursal VARCHAR(5), @DESVENDEDOR VARCHAR(5), @HASVENDEDOR VARCHAR(5), @EMPRE NUMERIC(9),@DESCOMPROBANTE VARCHAR(5), @HASCOMPROBANTE VARCHAR(5),@DTIPOVENTA NUMERIC(5), @HTIPOVENTA NUMERIC(5), @DesMoneda varchar(5), @HasMoneda varchar(5), @MONE VARCHAR(5)  set @Empre \t\t= " + Microsoft.VisualBasic.CompilerServices.StringType.FromLong(EmpCodigo);
+            this.sql = "DECLARE @DESDE DATETIME, @HASTA DATETIME, @DESNUMERO NUMERIC(18), @HASNUMERO NUMERIC(18),@DesSucursal VARCHAR(5), @HasSucursal VARCHAR(5), @DESVENDEDOR VARCHAR(5), @HASVENDEDOR VARCHAR(5), @EMPRE NUMERIC(9),@DESCOMPROBANTE VARCHAR(5), @HASCOMPROBANTE VARCHAR(5),@DTIPOVENTA NUMERIC(5), @HTIPOVENTA NUMERIC(5), @DesMoneda varchar(5), @HasMoneda varchar(5), @MONE VARCHAR(5)  set @Empre \t\t= " + EmpCodigo;
             this.sql = this.sql + "  set @Mone \t\t    = @MonedaInforme";
             this.sql = this.sql + "  set @DTipoventa\t= ";
-            this.sql = this.sql + Microsoft.VisualBasic.CompilerServices.StringType.FromInteger(DTipoDeVta);
+            this.sql = this.sql + DTipoDeVta;
             this.sql = this.sql + "  set @HTipoventa\t= ";
-            this.sql = this.sql + Microsoft.VisualBasic.CompilerServices.StringType.FromInteger(HTipoDeVta);
+            this.sql = this.sql + HTipoDeVta;
             this.sql = this.sql + "  ";
             this.sql = (this.sql + " SELECT  MAX(RTRIM(VN.NUMVENDEDOR)) AS NUMVENDEDOR, MAX(VN.CODVENDEDOR) AS CODVENDEDOR, MAX(RTRIM(VN.DESVENDEDOR)) AS VENDEDOR, MAX(RTRIM(S.NUMSUCURSAL)) AS NUMSUCURSAL, MAX(RTRIM(S.DESSUCURSAL)) AS SUCURSAL, SUM(V.TOTALEXENTA * V.COTIZACION1) AS TOTALEXENTA, SUM(V.TOTALGRAVADA * V.COTIZACION1) AS TOTALGRAVADAS, ") + "SUM(V.TOTALIVA * V.COTIZACION1) AS TOTALIVA, SUM(V.TOTALDESCUENTO * V.COTIZACION1) AS IMPORTEDESCUENTO, SUM((V.TOTALEXENTA * V.COTIZACION1) + ( V.TOTALGRAVADA * V.COTIZACION1) + (V.TOTALIVA * V.COTIZACION1) - (V.TOTALDESCUENTO * V.COTIZACION1)) AS IMPORTETOTAL, 'VENTAS' AS TIPOMOV FROM CLIENTES CL, VENTAS V, TIPOCOMPROBANTE TC, VENDEDOR VN, SUCURSAL S, MONEDA M WHERE CL.CODCLIENTE = V.CODCLIENTE AND V.CODCOMPROBANTE = TC.CODCOMPROBANTE AND V.CODVENDEDOR = VN.CODVENDEDOR AND V.CODSUCURSAL= S.CODSUCURSAL AND V.CODMONEDA = M.CODMONEDA AND V.CODEMPRESA = @empre AND V.ESTADO = 0 AND V.TIPOVENTA BETWEEN @DTIPOVENTA AND @HTIPOVENTA ";
             this.sql = (this.sql + condiciones + " GROUP BY VN.CODVENDEDOR ") + " UNION ALL " + " SELECT  MAX(RTRIM(VN.NUMVENDEDOR)) AS NUMVENDEDOR, MAX(VN.CODVENDEDOR) AS CODVENDEDOR, MAX(RTRIM(VN.DESVENDEDOR)) AS VENDEDOR, MAX(RTRIM(S.NUMSUCURSAL)) AS NUMSUCURSAL, MAX(RTRIM(S.DESSUCURSAL)) AS SUCURSAL, SUM(D.TOTALEXENTA * D.COTIZACION1) AS TOTALEXENTA, SUM(D.TOTALGRAVADA * D.COTIZACION1) AS TOTALGRAVADAS, SUM(D.TOTALIVA * D.COTIZACION1) AS TOTALIVA, SUM(D.TOTALDESCUENTO * D.COTIZACION1) AS IMPORTEDESCUENTO, SUM(D.TOTALDEVOLUCION * D.COTIZACION1) AS IMPORTETOTAL, 'DEVOLUCION' AS TIPOMOV FROM CLIENTES CL, VENDEDOR VN, SUCURSAL S, DEVOLUCION D WHERE CL.CODCLIENTE = D.CODCLIENTE AND CL.CODVENDEDOR = VN.CODVENDEDOR AND D.CODSUCURSAL= S.CODSUCURSAL AND D.CODEMPRESA = @empre ";
@@ -31,32 +29,32 @@ namespace TalnoTec
             {
                 this.cmd = new SqlCommand(this.sql, this.cnn);
                 this.cmd.CommandTimeout = 600;
-                this.cmd.Parameters.AddWithValue("@MonedaInforme", (object)MonedaInforme ?? string.Empty);
+                this.cmd.Parameters.AddWithValue("@MonedaInforme", MonedaInforme ?? string.Empty);
                 this.dar = this.cmd.ExecuteReader();
                 try
                 {
                     while (this.dar.Read())
                     {
                         row = set.Tables["Detalle"].NewRow();
-                        row["Campo1"] = RuntimeHelpers.GetObjectValue(this.dar["NUMSUCURSAL"]);
-                        row["Campo2"] = RuntimeHelpers.GetObjectValue(this.dar["NUMVENDEDOR"]);
-                        row["Campo4"] = RuntimeHelpers.GetObjectValue(this.dar["VENDEDOR"]);
-                        row["Campo7"] = RuntimeHelpers.GetObjectValue(this.dar["SUCURSAL"]);
-                        row["Campo8"] = RuntimeHelpers.GetObjectValue(this.dar["TIPOMOV"]);
-                        row["Numero1"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["TOTALEXENTA"], CotizacionMonedaInf);
-                        row["Numero2"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["TOTALGRAVADAS"], CotizacionMonedaInf);
-                        row["Numero3"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["TOTALIVA"], CotizacionMonedaInf);
-                        if (Microsoft.VisualBasic.CompilerServices.ObjectType.ObjTst(this.dar["TIPOMOV"], "VENTAS", false) == 0)
+                        row["Campo1"] = this.dar["NUMSUCURSAL"];
+                        row["Campo2"] = this.dar["NUMVENDEDOR"];
+                        row["Campo4"] = this.dar["VENDEDOR"];
+                        row["Campo7"] = this.dar["SUCURSAL"];
+                        row["Campo8"] = this.dar["TIPOMOV"];
+                        row["Numero1"] = Convert.ToDecimal(this.dar["TOTALEXENTA"]) / CotizacionMonedaInf;
+                        row["Numero2"] = Convert.ToDecimal(this.dar["TOTALGRAVADAS"]) / CotizacionMonedaInf;
+                        row["Numero3"] = Convert.ToDecimal(this.dar["TOTALIVA"]) / CotizacionMonedaInf;
+                        if ((string)this.dar["TIPOMOV"] == "VENTAS")
                         {
-                            row["Numero4"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["IMPORTETOTAL"], CotizacionMonedaInf);
+                            row["Numero4"] = Convert.ToDecimal(this.dar["IMPORTETOTAL"]) / CotizacionMonedaInf;
                             row["Numero5"] = 0;
                         }
                         else
                         {
                             row["Numero4"] = 0;
-                            row["Numero5"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["IMPORTETOTAL"], CotizacionMonedaInf);
+                            row["Numero5"] = Convert.ToDecimal(this.dar["IMPORTETOTAL"]) / CotizacionMonedaInf;
                         }
-                        row["Numero9"] = Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["IMPORTEDESCUENTO"], CotizacionMonedaInf);
+                        row["Numero9"] = Convert.ToDecimal(this.dar["IMPORTEDESCUENTO"]) / CotizacionMonedaInf;
                         set.Tables["Detalle"].Rows.Add(row);
                     }
                     row = set.Tables["Cabecera"].NewRow();
@@ -78,9 +76,7 @@ namespace TalnoTec
                 }
                 catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex);
                     Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
-                    ProjectData.ClearProjectError();
                 }
                 finally
                 {
@@ -91,10 +87,8 @@ namespace TalnoTec
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
                 this.ser.Cerrar(ref this.cnn);
-                ProjectData.ClearProjectError();
             }
             return set;
         }
@@ -106,7 +100,7 @@ namespace TalnoTec
             set.Dispose();
             set.ReadXml(Direccion);
             this.cnn = this.ser.Abrir();
-            this.sql = "SELECT RTRIM(CL.NUMCLIENTE) AS NUMCLIENTE, (RTRIM(CL.APELLIDO)+' , '+RTRIM(CL.NOMBRE)) AS CLIENTE, RTRIM(CR.NUMCHEQUE) AS NUMCHEQUE, CR.CODMONEDA, RTRIM(M.NUMMONEDA) AS NUMMONEDA, RTRIM(M.DESMONEDA) AS DESMONEDA, RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, ISNULL(RTRIM(TP.NUMTIPOCOMPRO), '') AS NUMTIPOCOMPRO, ISNULL(RTRIM(C.NUMCOMPROBANTE), '') AS NUMRECIBO, RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, RTRIM(B.NUMBANCO) AS NUMBANCO, RTRIM(B.DESBANCO) AS DESBANCO, CONVERT(VARCHAR(10), C.FECHACOBRO, 103) AS FECHAMOV, CONVERT(VARCHAR(10), CR.FECHAVCTO, 103) AS FECHAVENCIMIENTO, CONVERT(VARCHAR(10), CR.FECGRA, 103) AS FECGRA, RTRIM(TC.NUMFORCOBRO) AS NUMFORCOBRO, RTRIM(TC.DESFORCOBRO) AS DESFORCOBRO, RTRIM(E.NUMESTADO) AS NUMESTADO, RTRIM(E.DESESTADO) AS DESESTADO, RTRIM(U.USUGRA) AS USUGRA, CR.IMPORTE AS IMPORTE, (CR.IMPORTE * CR.COTIZACION1) AS IMPORTEINFORME, RTRIM(CR.LIBRADOR) AS LIBRADOR FROM CHEQUERECIBIDO CR INNER JOIN MONEDA M ON CR.CODMONEDA = M.CODMONEDA INNER JOIN SUCURSAL S ON CR.CODSUCURSAL = S.CODSUCURSAL INNER JOIN BANCO B ON CR.CODBANCO = B.CODBANCO LEFT OUTER JOIN COBRANZAS C ON CR.CODCOBRANZA = C.CODCOBRANZA AND CR.COB_CODMONEDA = C.MON_CODMONEDA AND CR.CODFORCOBRO = C.CODFORCOBRO LEFT OUTER JOIN TIPOCOMPROBANTE TP ON C.CODCOMPROBANTE = TP.CODCOMPROBANTE LEFT OUTER JOIN TIPOFORMACOBRO TC ON CR.CODFORCOBRO = TC.CODFORCOBRO LEFT OUTER JOIN ESTADOCHEQUE E ON CR.CODESTADO = E.CODESTADO LEFT OUTER JOIN USUARIO U ON CR.CODUSUARIO = U.CODUSUARIO LEFT OUTER JOIN CLIENTES CL ON C.CODCLIENTE = CL.CODCLIENTE WHERE CR.CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.StringType.FromLong(EmpCodigo) + " ";
+            this.sql = "SELECT RTRIM(CL.NUMCLIENTE) AS NUMCLIENTE, (RTRIM(CL.APELLIDO)+' , '+RTRIM(CL.NOMBRE)) AS CLIENTE, RTRIM(CR.NUMCHEQUE) AS NUMCHEQUE, CR.CODMONEDA, RTRIM(M.NUMMONEDA) AS NUMMONEDA, RTRIM(M.DESMONEDA) AS DESMONEDA, RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, ISNULL(RTRIM(TP.NUMTIPOCOMPRO), '') AS NUMTIPOCOMPRO, ISNULL(RTRIM(C.NUMCOMPROBANTE), '') AS NUMRECIBO, RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, RTRIM(B.NUMBANCO) AS NUMBANCO, RTRIM(B.DESBANCO) AS DESBANCO, CONVERT(VARCHAR(10), C.FECHACOBRO, 103) AS FECHAMOV, CONVERT(VARCHAR(10), CR.FECHAVCTO, 103) AS FECHAVENCIMIENTO, CONVERT(VARCHAR(10), CR.FECGRA, 103) AS FECGRA, RTRIM(TC.NUMFORCOBRO) AS NUMFORCOBRO, RTRIM(TC.DESFORCOBRO) AS DESFORCOBRO, RTRIM(E.NUMESTADO) AS NUMESTADO, RTRIM(E.DESESTADO) AS DESESTADO, RTRIM(U.USUGRA) AS USUGRA, CR.IMPORTE AS IMPORTE, (CR.IMPORTE * CR.COTIZACION1) AS IMPORTEINFORME, RTRIM(CR.LIBRADOR) AS LIBRADOR FROM CHEQUERECIBIDO CR INNER JOIN MONEDA M ON CR.CODMONEDA = M.CODMONEDA INNER JOIN SUCURSAL S ON CR.CODSUCURSAL = S.CODSUCURSAL INNER JOIN BANCO B ON CR.CODBANCO = B.CODBANCO LEFT OUTER JOIN COBRANZAS C ON CR.CODCOBRANZA = C.CODCOBRANZA AND CR.COB_CODMONEDA = C.MON_CODMONEDA AND CR.CODFORCOBRO = C.CODFORCOBRO LEFT OUTER JOIN TIPOCOMPROBANTE TP ON C.CODCOMPROBANTE = TP.CODCOMPROBANTE LEFT OUTER JOIN TIPOFORMACOBRO TC ON CR.CODFORCOBRO = TC.CODFORCOBRO LEFT OUTER JOIN ESTADOCHEQUE E ON CR.CODESTADO = E.CODESTADO LEFT OUTER JOIN USUARIO U ON CR.CODUSUARIO = U.CODUSUARIO LEFT OUTER JOIN CLIENTES CL ON C.CODCLIENTE = CL.CODCLIENTE WHERE CR.CODEMPRESA = " + EmpCodigo + " ";
             this.sql = this.sql + condiciones + "ORDER BY S.NUMSUCURSAL, E.NUMESTADO, " + "CONVERT(DATETIME, " + tipoFecha + ", 103), NUMTIPOCOMPRO, NUMRECIBO, NUMBANCO, NUMCHEQUE " + orden + Ascendente;
             try
             {
@@ -118,48 +112,41 @@ namespace TalnoTec
                     while (this.dar.Read())
                     {
                         row = set.Tables["Detalle"].NewRow();
-                        row["Campo1"] = RuntimeHelpers.GetObjectValue(this.dar["NUMSUCURSAL"]);
-                        row["Campo2"] = RuntimeHelpers.GetObjectValue(this.dar["DESSUCURSAL"]);
-                        row["Campo3"] = RuntimeHelpers.GetObjectValue(this.dar["NUMESTADO"]);
-                        row["Campo4"] = RuntimeHelpers.GetObjectValue(this.dar["DESESTADO"]);
-                        if (Microsoft.VisualBasic.CompilerServices.StringType.StrCmp(tipoFecha, "CR.FECHAVCTO", false) == 0)
+                        row["Campo1"] = this.dar["NUMSUCURSAL"];
+                        row["Campo2"] = this.dar["DESSUCURSAL"];
+                        row["Campo3"] = this.dar["NUMESTADO"];
+                        row["Campo4"] = this.dar["DESESTADO"];
+                        if (tipoFecha == "CR.FECHAVCTO")
                         {
-                            row["Campo5"] = RuntimeHelpers.GetObjectValue(this.dar["FECHAVENCIMIENTO"]);
+                            row["Campo5"] = this.dar["FECHAVENCIMIENTO"];
                             row["Campo14"] = "Fecha Vencimiento:";
-                            row["Campo12"] = RuntimeHelpers.GetObjectValue(this.dar["FECHAMOV"]);
+                            row["Campo12"] = this.dar["FECHAMOV"];
                             row["Campo15"] = " Emision";
                         }
                         else
                         {
-                            row["Campo5"] = RuntimeHelpers.GetObjectValue(this.dar["FECHAMOV"]);
+                            row["Campo5"] = this.dar["FECHAMOV"];
                             row["Campo14"] = "Fecha Movimiento:";
-                            row["Campo12"] = RuntimeHelpers.GetObjectValue(this.dar["FECHAVENCIMIENTO"]);
+                            row["Campo12"] = this.dar["FECHAVENCIMIENTO"];
                             row["Campo15"] = " Vcto.";
                         }
-                        row["Campo16"] = RuntimeHelpers.GetObjectValue(this.dar["NUMTIPOCOMPRO"]);
-                        row["Campo17"] = RuntimeHelpers.GetObjectValue(this.dar["NUMRECIBO"]);
-                        row["Campo6"] = RuntimeHelpers.GetObjectValue(this.dar["NUMBANCO"]);
-                        row["Campo7"] = RuntimeHelpers.GetObjectValue(this.dar["DESBANCO"]);
-                        row["Campo8"] = RuntimeHelpers.GetObjectValue(this.dar["NUMCHEQUE"]);
-                        row["Campo9"] = RuntimeHelpers.GetObjectValue(this.dar["NUMCLIENTE"]);
-                        row["Campo10"] = RuntimeHelpers.GetObjectValue(this.dar["CLIENTE"]);
-                        row["Campo11"] = RuntimeHelpers.GetObjectValue(this.dar["NUMMONEDA"]);
-                        row["Campo13"] = RuntimeHelpers.GetObjectValue(this.dar["LIBRADOR"]);
-                        row["Numero1"] = RuntimeHelpers.GetObjectValue(this.dar["IMPORTE"]);
-                        if (Microsoft.VisualBasic.CompilerServices.ObjectType.ObjTst(codMoneda, this.dar["CODMONEDA"], false) == 0)
+                        row["Campo16"] = this.dar["NUMTIPOCOMPRO"];
+                        row["Campo17"] = this.dar["NUMRECIBO"];
+                        row["Campo6"] = this.dar["NUMBANCO"];
+                        row["Campo7"] = this.dar["DESBANCO"];
+                        row["Campo8"] = this.dar["NUMCHEQUE"];
+                        row["Campo9"] = this.dar["NUMCLIENTE"];
+                        row["Campo10"] = this.dar["CLIENTE"];
+                        row["Campo11"] = this.dar["NUMMONEDA"];
+                        row["Campo13"] = this.dar["LIBRADOR"];
+                        row["Numero1"] = this.dar["IMPORTE"];
+                        if (codMoneda == Convert.ToDecimal(this.dar["CODMONEDA"]))
                         {
-                            row["Numero2"] = RuntimeHelpers.GetObjectValue(this.dar["IMPORTE"]);
+                            row["Numero2"] = this.dar["IMPORTE"];
                         }
                         else
                         {
-                            bool[] CopyBack = new bool[] { false, true };
-                            object[] _objArray = new object[] { Microsoft.VisualBasic.CompilerServices.ObjectType.DivObj(this.dar["IMPORTEINFORME"], CotizacionMonedaInf), decimalMonedaInf };
-                            object objectValue = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(null, typeof(Math), "Round", _objArray, null, null, CopyBack));
-                            if (CopyBack[1])
-                            {
-                                decimalMonedaInf = Conversions.ToInteger(_objArray[1]);
-                            }
-                            row["Numero2"] = objectValue;
+                            row["Numero2"] = Math.Round(Convert.ToDecimal(this.dar["IMPORTEINFORME"]) / CotizacionMonedaInf, decimalMonedaInf);
                         }
                         row["Numero3"] = CotizacionMonedaInf;
                         set.Tables["Detalle"].Rows.Add(row);
@@ -184,9 +171,7 @@ namespace TalnoTec
                 }
                 catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex);
                     Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
-                    ProjectData.ClearProjectError();
                 }
                 finally
                 {
@@ -197,10 +182,8 @@ namespace TalnoTec
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
                 this.ser.Cerrar(ref this.cnn);
-                ProjectData.ClearProjectError();
             }
             return set;
         }
@@ -212,35 +195,33 @@ namespace TalnoTec
             set.ReadXml(Direccion);
             this.cnn = this.ser.Abrir();
             this.sql = "";
-            this.sql = "SELECT RTRIM(E.NUMESTADO) AS NUMESTADO, RTRIM(E.DESESTADO) AS DESESTADO, CASE E.PRIORIDAD WHEN 1 THEN 'SI' WHEN 0 THEN 'NO' END AS PRIORIDAD, RTRIM(U.DESUSUARIO) AS DESUSUARIO,ISNULL(E.CODPLANCUENTA, 0) AS CODPLANCUENTA, ISNULL(RTRIM(CAST((SELECT P.NUMPLANCUENTA FROM PLANCUENTAS P WHERE P.CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.StringType.FromLong(EmpCodigo) + " AND E.CODPLANCUENTA = P.CODPLANCUENTA) AS VARCHAR(40))),'')  AS NUMPLANCUENTA, ISNULL(RTRIM(CAST((SELECT P.DESPLANCUENTA FROM PLANCUENTAS P WHERE P.CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.StringType.FromLong(EmpCodigo) + " AND E.CODPLANCUENTA = P.CODPLANCUENTA) AS VARCHAR(40))),'')  AS DESPLANCUENTA, E.CODUSUARIO AS CODUSUARIO, CONVERT(VARCHAR(10), E.FECGRA,103) AS FECGRA FROM ESTADOCHEQUE E, USUARIO U WHERE E.CODUSUARIO = U.CODUSUARIO AND E.CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.StringType.FromLong(EmpCodigo);
+            this.sql = "SELECT RTRIM(E.NUMESTADO) AS NUMESTADO, RTRIM(E.DESESTADO) AS DESESTADO, CASE E.PRIORIDAD WHEN 1 THEN 'SI' WHEN 0 THEN 'NO' END AS PRIORIDAD, RTRIM(U.DESUSUARIO) AS DESUSUARIO,ISNULL(E.CODPLANCUENTA, 0) AS CODPLANCUENTA, ISNULL(RTRIM(CAST((SELECT P.NUMPLANCUENTA FROM PLANCUENTAS P WHERE P.CODEMPRESA = " + EmpCodigo + " AND E.CODPLANCUENTA = P.CODPLANCUENTA) AS VARCHAR(40))),'')  AS NUMPLANCUENTA, ISNULL(RTRIM(CAST((SELECT P.DESPLANCUENTA FROM PLANCUENTAS P WHERE P.CODEMPRESA = " + EmpCodigo + " AND E.CODPLANCUENTA = P.CODPLANCUENTA) AS VARCHAR(40))),'')  AS DESPLANCUENTA, E.CODUSUARIO AS CODUSUARIO, CONVERT(VARCHAR(10), E.FECGRA,103) AS FECGRA FROM ESTADOCHEQUE E, USUARIO U WHERE E.CODUSUARIO = U.CODUSUARIO AND E.CODEMPRESA = " + EmpCodigo;
             this.cmd = new SqlCommand(this.sql, this.cnn);
             this.dar = this.cmd.ExecuteReader();
             try
             {
-                long num = 0L;
+                long NumReg = 0;
                 while (this.dar.Read())
                 {
                     row = set.Tables["Detalle"].NewRow();
-                    row["Campo1"] = RuntimeHelpers.GetObjectValue(this.dar["NUMESTADO"]);
-                    row["Campo2"] = RuntimeHelpers.GetObjectValue(this.dar["DESESTADO"]);
-                    row["Campo3"] = RuntimeHelpers.GetObjectValue(this.dar["PRIORIDAD"]);
-                    row["Campo4"] = RuntimeHelpers.GetObjectValue(this.dar["NUMPLANCUENTA"]);
-                    row["Campo5"] = RuntimeHelpers.GetObjectValue(this.dar["DESPLANCUENTA"]);
-                    row["Campo6"] = RuntimeHelpers.GetObjectValue(this.dar["FECGRA"]);
-                    row["Campo7"] = RuntimeHelpers.GetObjectValue(this.dar["CODUSUARIO"]);
+                    row["Campo1"] = this.dar["NUMESTADO"];
+                    row["Campo2"] = this.dar["DESESTADO"];
+                    row["Campo3"] = this.dar["PRIORIDAD"];
+                    row["Campo4"] = this.dar["NUMPLANCUENTA"];
+                    row["Campo5"] = this.dar["DESPLANCUENTA"];
+                    row["Campo6"] = this.dar["FECGRA"];
+                    row["Campo7"] = this.dar["CODUSUARIO"];
                     set.Tables["Detalle"].Rows.Add(row);
-                    num += 1L;
+                    NumReg++;
                 }
                 row = set.Tables["Cabecera"].NewRow();
                 row["Campo1"] = EmpDescripcion;
-                row["Numero1"] = num;
+                row["Numero1"] = NumReg;
                 set.Tables["Cabecera"].Rows.Add(row);
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 Interaction.MsgBox("Error\r\n" + ex.Message, MsgBoxStyle.OkOnly, null);
-                ProjectData.ClearProjectError();
             }
             finally
             {

@@ -1,5 +1,4 @@
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Data;
 using System.Data.SqlClient;
@@ -52,7 +51,7 @@ namespace TalnoTec
                         dr["Campo5"] = dar["USUARIO"];
                         dr["Campo6"] = dar["FECGRA"];
                         ds.Tables["Detalle"].Rows.Add(dr);
-                        cantidadRegistro = checked(cantidadRegistro + 1L);
+                        cantidadRegistro++;
                     }
                     dr = ds.Tables["Cabecera"].NewRow();
                     dr["Campo1"] = EmpDescripcion;
@@ -316,7 +315,7 @@ namespace TalnoTec
                     dr["Campo3"] = dar["FECHA"];
                     dr["Numero1"] = dar["NUMERO"];
                     dr["Campo4"] = dar["OBSERVACION"];
-                    if (Operators.ConditionalCompareObjectEqual(dar["MODALIDADPAGO"], "CONTADO", false))
+                    if ((string)dar["MODALIDADPAGO"] == "CONTADO")
                     {
                         if (Convert.ToDouble(codMoneda) == Convert.ToDouble(dar["CODMONEDA"].ToString()))
                         {

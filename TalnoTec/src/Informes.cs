@@ -99,7 +99,7 @@ namespace TalnoTec
 						dr["Campo6"] = dar["NUMFACTURA"];
 						dr["Campo7"] = dar["SUCURSAL"];
 						dr["Campo8"] = dar["CLIENTE"];
-						if (codMoneda == Conversions.ToDouble( dar["CODMONEDA"]))
+						if (codMoneda == Convert.ToDouble(dar["CODMONEDA"]))
 						{
 							dr["Numero1"] = dar["TOTALEXENTA"];
 							dr["Numero2"] = dar["TOTALGRAVADAS"];
@@ -111,13 +111,13 @@ namespace TalnoTec
 						}
 						else
 						{
-							dr["Numero1"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["TOTALEXENTAINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero2"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["TOTALGRAVADASINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero3"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["TOTALIVAINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero4"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["IMPORTETOTALFACTURAINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero5"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["IMPORTEUTILIDADINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero8"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["TOTALCOSTOINFORME"], CotizacionMonedaInf)), canDecimales);
-							dr["Numero9"] = System.Math.Round(Conversions.ToDouble(Operators.DivideObject(dar["IMPORTEDESCUENTOINFORME"], CotizacionMonedaInf)), canDecimales);							
+							dr["Numero1"] = Math.Round(Convert.ToDouble(dar["TOTALEXENTAINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero2"] = Math.Round(Convert.ToDouble(dar["TOTALGRAVADASINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero3"] = Math.Round(Convert.ToDouble(dar["TOTALIVAINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero4"] = Math.Round(Convert.ToDouble(dar["IMPORTETOTALFACTURAINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero5"] = Math.Round(Convert.ToDouble(dar["IMPORTEUTILIDADINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero8"] = Math.Round(Convert.ToDouble(dar["TOTALCOSTOINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);
+							dr["Numero9"] = Math.Round(Convert.ToDouble(dar["IMPORTEDESCUENTOINFORME"]) / Convert.ToDouble(CotizacionMonedaInf), canDecimales);							
 						}
 						dr["Numero6"] = dar["PORCENTAJEUTILIDAD"];
 						dr["Numero7"] = dar["PORCENTAJEDESCUENTO"];	

@@ -169,7 +169,7 @@ Public Class ImpresionNueva
    Private Sub Salir(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
       Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
       If KeyAscii = 27 Then
-         If MsgBox("¿Desea cancelar la carga y Salir?", 36, "Impresión de Código de Barra") = 6 Then
+         If MsgBox("¿Desea cancelar la carga y Salir?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Impresión de Código de Barra") = MsgBoxResult.Yes Then
             End
          End If
       End If
@@ -381,7 +381,6 @@ Public Class ImpresionNueva
    Private Sub TextBox9_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox9.KeyPress
       Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
       If KeyAscii = 42 Then
-         Dim ds As DataSet = New DataSet
          MdBuscador.Buscar_Tabla_Ultimo("PRODUCTOS P LEFT OUTER JOIN TALLE T ON T.NUMTALLE = P.NUMTALLE AND T.CODEMPRESA = P.TAL_CODEMPRESA LEFT OUTER JOIN COLOR C ON P.NUMCOLOR = C.NUMCOLOR", "RTRIM(P.DESPRODUCTO) + ' - ' + ISNULL(RTRIM(C.DESCOLOR),'') + ' - ' + ISNULL(RTRIM(T.DESTALLE),'')", "P.CODPRODUCTO", "P.CODIGOBARRA", "Productos", "P.CODEMPRESA =", "", "", "", "", "", "", "", "", "", "")
          If MdBuscador.Campo_clave_tablas <> 0 Then
             TextBox9.Tag = MdBuscador.Campo_clave_tablas
@@ -742,18 +741,17 @@ Public Class ImpresionNueva
 
 
          dgDetalle.DataSource = detDetalle
-         Dim long_ As Integer
+         Dim UltimaFila As Integer
          Dim CeldaActiva As DataGridCell
-         long_ = detDetalle.Rows.Count - 1
-         CeldaActiva = New DataGridCell(long_, 0)
+         UltimaFila = detDetalle.Rows.Count - 1
+         CeldaActiva = New DataGridCell(UltimaFila, 0)
          dgDetalle.CurrentCell = CeldaActiva
       End If
    End Sub
 
    Private Sub EliminarDetalle()
       If Linea <> 0 Then
-         If MsgBox("¿Desea eliminar este detalle?", 36, "Ajuste") = MsgBoxResult.Yes Then
-            Dim ds As DataSet = New DataSet
+         If MsgBox("¿Desea eliminar este detalle?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Ajuste") = MsgBoxResult.Yes Then
             Dim lin As Integer
 
             lin = Linea - 1
@@ -781,10 +779,10 @@ Public Class ImpresionNueva
 
       If detDetalle.Rows.Count <> 0 Then
          dgDetalle.DataSource = detDetalle
-         Dim long_ As Integer
+         Dim UltimaFila As Integer
          Dim CeldaActiva As DataGridCell
-         long_ = detDetalle.Rows.Count - 1
-         CeldaActiva = New DataGridCell(long_, 0)
+         UltimaFila = detDetalle.Rows.Count - 1
+         CeldaActiva = New DataGridCell(UltimaFila, 0)
          dgDetalle.CurrentCell = CeldaActiva
       Else
          dgDetalle.TableStyles.Clear()
@@ -841,7 +839,7 @@ Public Class ImpresionNueva
 
 #Region "Controles Botones"
 
-   Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLimpiar.Click
+   Private Sub cmdLimpiar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLimpiar.Click
       Limpiar()
    End Sub
 
@@ -865,7 +863,6 @@ Public Class ImpresionNueva
 #Region "BuscarProducto"
    Public Sub buscar_tabla(ByVal nombre_tabla As String, ByVal nombre_campo_descripcion As String, ByVal nombre_campo_codigo As String, ByVal nombre_campo_numcodigo As String, Optional ByVal orden As Long = 0)
       Dim f As New BuscarProducto
-      Dim FuncionBusqueda As New Funcion.Funcion
       MdBuscador.Campo_clave_tablas = 0
       Principal.CodigoBus = nombre_campo_codigo
       Principal.NumCodigoBus = nombre_campo_numcodigo
@@ -894,7 +891,6 @@ Public Class ImpresionNueva
    End Sub
    Public Sub buscar_producto(ByVal nombre_tabla As String, ByVal nombre_campo_descripcion As String, ByVal nombre_campo_codigo As String, ByVal nombre_campo_numcodigo As String, Optional ByVal orden As Long = 0)
       Dim f As New BuscarProducto
-      Dim FuncionBusqueda As New Funcion.Funcion
       MdBuscador.Campo_clave_tablas = 0
       Principal.CodigoBus = nombre_campo_codigo
       Principal.DescripcionBus = nombre_campo_descripcion
@@ -936,7 +932,7 @@ Public Class ImpresionNueva
       e.HasMorePages = False
    End Sub
 
-   Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+   Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
       LPTPORT = "LPT1"
       LPTPORT = "\??\USB#VID_0A5F&PID_0164#D5N224201549#{a5dcbf10-6530-11d2-901f-00c04fb951ed}"
       Dim RemitoImpre As String = RichTextBox1.Text
@@ -961,7 +957,6 @@ Public Class ImpresionNueva
 
       If detDetalle.Rows.Count > 0 Then
 
-         Dim i As Object = 0
          Dim h As Long
          Dim x As Long
          Dim Texto As String
@@ -1003,7 +998,6 @@ Public Class ImpresionNueva
                writer.WriteLine("P1")
 
             Next
-            i += 1
 
          Next
       End If

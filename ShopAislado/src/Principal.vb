@@ -3,8 +3,8 @@ Imports SentConfiguracion
 Module Principal
     Private configuracionDatos As New SentConfiguracion.Configuracion
     Private dr As SqlClient.SqlDataReader
-#Region "Parmetros Cargados"
-    'Parmetros Cargados por el usuario al iniciar el mismo
+#Region "Parámetros Cargados"
+    'Parámetros Cargados por el usuario al iniciar el mismo
     'Para el usuario del sistema
     Public UsuCodigo As Long
     Public UsuDescripcion As String
@@ -280,7 +280,7 @@ Module Principal
 
     End Sub
 
-    'Parmetros Cargados por el programador
+    'Parámetros Cargados por el programador
 
 
     Public UsuCodigoAcceso As Long
